@@ -62,6 +62,7 @@ Public Class MainWindow
             AddHandler m_objData.ProgressChanged, AddressOf m_objData_ProgressChanged
             AddHandler m_objData.RunWorkerCompleted, AddressOf m_objData_RunWorkerCompleted
             mnuShowProcessing.Header = "Loading the xml file"
+            pbarLoad.Maximum = 100 ' a check leaves it at the profile count
             pbarLoad.Value = 0
             m_objData.Load(Filename, "")
         Catch ex As Exception
