@@ -59,8 +59,6 @@ Public Class MainWindow
             mnuCheckCrew.IsEnabled = False
             mnuCheckCast.IsEnabled = False
             m_objData = New ProData()
-            AddHandler m_objData.ProgressChanged, AddressOf m_objData_ProgressChanged
-            AddHandler m_objData.RunWorkerCompleted, AddressOf m_objData_RunWorkerCompleted
             mnuShowProcessing.Header = "Loading the xml file"
             pbarLoad.Maximum = 100 ' a check leaves it at the profile count
             pbarLoad.Value = 0
@@ -161,10 +159,10 @@ Public Class MainWindow
     Private Sub m_bgw_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles m_bgw.RunWorkerCompleted
         Try
             ' Neighbours in sorted order are compared, so the loop stops one short of the end.
-            ' With fewer than two names it does not run. The Contains check keeps a name from
-            ' being listed twice.
+            ' With fewer than two names it does not run. Neighbours with the same key in differing
+            ' forms are listed. The Contains check keeps a name from being listed twice.
             For i As Integer = 0 To slNames.Count() - 2
-                If (slNames.Values(i).Compare(slNames.Values(i + 1))) Then
+                If slNames.Values(i).Key = slNames.Values(i + 1).Key AndAlso Not slNames.Values(i).Compare(slNames.Values(i + 1)) Then
                     Dim strName As String = slNames.Values(i).FullName
                     If Not lstNames.Items.Contains(strName) Then lstNames.Items.Add(strName)
                 End If

@@ -27,19 +27,18 @@ Public Class clsName
     End Property
 
     ''' <summary>
-    ''' The FullName followed by the parts as entered, so that the forms of one name get different
-    ''' keys that stand next to each other when sorted.
+    ''' The FullName, so that every form of one name gets the same key.
     ''' </summary>
     Public ReadOnly Property Key As String
         Get
-            Return String.Join("|", FullName, m_FirstName, m_MiddleName, m_LastName)
+            Return FullName
         End Get
     End Property
 
     ''' <summary>
-    ''' True when both are the same name, however it was split into first, middle and last name.
+    ''' True when both are the same form: the same first, middle and last name.
     ''' </summary>
     Public Function Compare(other As clsName) As Boolean
-        Return FullName = other.FullName
+        Return m_FirstName = other.m_FirstName AndAlso m_MiddleName = other.m_MiddleName AndAlso m_LastName = other.m_LastName
     End Function
 End Class

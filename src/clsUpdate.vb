@@ -56,27 +56,28 @@ Public Class clsUpdate
         Try
             dict = New Dictionary(Of String, String)
 
-            Dim client As New WebClient()
-            Dim infoReader As Stream
-            Dim reader As StreamReader
-            Try
-                client.Headers.Add("User-Agent: Other")
-                ' A failed download returns False without showing an error.
-                infoReader = client.OpenRead(VersionFile)
-            Catch ex As Exception
-                Return False
-            End Try
-            reader = New StreamReader(infoReader)
-            Do While reader.Peek >= 0
-                ' Split with no arguments cuts on whitespace. A line with any field count other
-                ' than two, such as one with a trailing space, is skipped. A name listed twice
-                ' makes Add throw; the error is shown and the lines read so far are kept.
-                Dim txtline() As String = reader.ReadLine().Split
-                If txtline.Count = 2 Then
-                    dict.Add(txtline(0), txtline(1))
-                    ok = True
-                End If
-            Loop
+            Using client As New WebClient()
+                Dim infoReader As Stream
+                Try
+                    client.Headers.Add("User-Agent: Other")
+                    ' A failed download returns False without showing an error.
+                    infoReader = client.OpenRead(VersionFile)
+                Catch ex As Exception
+                    Return False
+                End Try
+                Using reader As New StreamReader(infoReader)
+                    Do While reader.Peek >= 0
+                        ' Split with no arguments cuts on whitespace. A line with any field count other
+                        ' than two, such as one with a trailing space, is skipped. A name listed twice
+                        ' makes Add throw; the error is shown and the lines read so far are kept.
+                        Dim txtline() As String = reader.ReadLine().Split
+                        If txtline.Count = 2 Then
+                            dict.Add(txtline(0), txtline(1))
+                            ok = True
+                        End If
+                    Loop
+                End Using
+            End Using
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
