@@ -30,10 +30,10 @@ Public Class clsUpdate
     End Function
 
     Public Shared Function CheckUpdate(assembly As Reflection.Assembly) As String
-        Dim List1 As String() = assembly.FullName.Split(","c)
-        Dim ProgName As String = List1(0)
-        Dim List2 As String() = List1(1).Split("="c)(1).Split("."c)
-        Dim CurrentVersion As String = String.Join(".", List2(0), List2(1), List2(2))
+        Dim nameParts As String() = assembly.FullName.Split(","c)
+        Dim ProgName As String = nameParts(0)
+        Dim versionParts As String() = nameParts(1).Split("="c)(1).Split("."c)
+        Dim CurrentVersion As String = String.Join(".", versionParts(0), versionParts(1), versionParts(2))
         Return CheckUpdate(ProgName, CurrentVersion)
     End Function
 
@@ -85,20 +85,19 @@ Public Class clsUpdate
     End Function
 
     ''' <summary>
-    ''' newVer holds the running version and oldVer the listed one. Parts are compared as numbers,
-    ''' so 1.10.0 is higher than 1.9.0. Equal versions, fewer than three parts or a non-numeric part
-    ''' give False.
+    ''' Parts of the running and the listed version are compared as numbers, so 1.10.0 is higher
+    ''' than 1.9.0. Equal versions, fewer than three parts or a non-numeric part give False.
     ''' </summary>
     Private Shared Function NewExists(ProgName As String, CurrentVersion As String) As Boolean
         Try
-            Dim newVer() As String = CurrentVersion.Split(".".ToCharArray)
-            Dim oldVer() As String = dict.Item(ProgName).Split(".".ToCharArray)
-            If CInt(newVer(0)) > CInt(oldVer(0)) Then Return False
-            If CInt(newVer(0)) < CInt(oldVer(0)) Then Return True
-            If CInt(newVer(1)) > CInt(oldVer(1)) Then Return False
-            If CInt(newVer(1)) < CInt(oldVer(1)) Then Return True
-            If CInt(newVer(2)) > CInt(oldVer(2)) Then Return False
-            If CInt(newVer(2)) < CInt(oldVer(2)) Then Return True
+            Dim currentVer() As String = CurrentVersion.Split(".".ToCharArray)
+            Dim listedVer() As String = dict.Item(ProgName).Split(".".ToCharArray)
+            If CInt(currentVer(0)) > CInt(listedVer(0)) Then Return False
+            If CInt(currentVer(0)) < CInt(listedVer(0)) Then Return True
+            If CInt(currentVer(1)) > CInt(listedVer(1)) Then Return False
+            If CInt(currentVer(1)) < CInt(listedVer(1)) Then Return True
+            If CInt(currentVer(2)) > CInt(listedVer(2)) Then Return False
+            If CInt(currentVer(2)) < CInt(listedVer(2)) Then Return True
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
