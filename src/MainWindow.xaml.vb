@@ -33,7 +33,7 @@ Public Class MainWindow
 
     Private Sub m_objData_ProgressChanged(sender As Object, e As ProgressChangedEventArgs) Handles m_objData.ProgressChanged
         Try
-            mnuShowProcessing.Header = (String.Format("Processing {0}%", e.ProgressPercentage))
+            mnuShowProcessing.Header = String.Format("Processing {0}%", e.ProgressPercentage)
             pbarLoad.Value = e.ProgressPercentage
         Catch ex As Exception
             clsError.ShowError(ex)
@@ -124,7 +124,7 @@ Public Class MainWindow
                                 ' Compare returns True are not added.
                                 Dim iIndx As Integer = slNames(objName.Key).Index + 1
                                 slNames(objName.Key).Index = iIndx
-                                slNames.Add(objName.Key & (iIndx.ToString), objName)
+                                slNames.Add(objName.Key & iIndx.ToString, objName)
                             End If
                         End If
                     Next
@@ -139,7 +139,7 @@ Public Class MainWindow
                             If Not slNames(objName.Key).Compare(objName) Then
                                 Dim iIndx As Integer = slNames(objName.Key).Index + 1
                                 slNames(objName.Key).Index = iIndx
-                                slNames.Add(objName.Key & (iIndx.ToString), objName)
+                                slNames.Add(objName.Key & iIndx.ToString, objName)
                             End If
                         End If
                     Next

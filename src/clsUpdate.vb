@@ -20,9 +20,8 @@ Public Class clsUpdate
             If Not BuildDictionary() Then Return String.Empty
             If Not dict.ContainsKey(ProgName) Then Return String.Empty
             If dict.Item(ProgName) = CurrentVersion Then Return String.Empty
-            Dim NewVer As String = dict.Item(ProgName)
             If Not NewExists(ProgName, CurrentVersion) Then Return String.Empty
-            Return NewVer
+            Return dict.Item(ProgName)
         Catch ex As Exception
             clsError.ShowError(ex)
             Return String.Empty
